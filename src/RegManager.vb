@@ -349,7 +349,7 @@ Bailout:
                 RegistryRights.ReadKey, _
                 RegistryRights.WriteKey, _
                 RegistryRights.ExecuteKey
-                sRet = [Enum].GetName(GetType(RegistryRights), RegistryRights.FullControl)
+                sRet = [Enum].GetName(GetType(RegistryRights), Value)
             Case Else
                 ' Each set flag adds its name followed by a space, and the trailing space is
                 ' trimmed at the end. For example, QueryValues Or SetValue gives "QueryValues
