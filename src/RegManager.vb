@@ -43,12 +43,24 @@ Public Class RegManager
             GoTo Bailout
         End If
         oRegAccSec = oRegKey.GetAccessControl(AccessControlSections.Access Or AccessControlSections.Owner Or AccessControlSections.Group)
-        Dim ntOwner = DirectCast(oRegAccSec.GetOwner(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+        Dim ntOwner As NTAccount
+        Try
+            ntOwner = DirectCast(oRegAccSec.GetOwner(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+        Catch ex As Exception
+            sb.AppendLine("GetOwner" & vbNewLine & ex.ToString)
+            GoTo Bailout
+        End Try
         If ntOwner Is Nothing Then
             sb.AppendLine("Owner konnte nicht ermittelt werden.")
         End If
         sb.AppendLine(String.Format("Owner: NTAccount({0}) SID({1})", ntOwner.Value, ntOwner.Translate(GetType(SecurityIdentifier))))
-        Dim ntGroup = DirectCast(oRegAccSec.GetGroup(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+        Dim ntGroup As NTAccount
+        Try
+            ntGroup = DirectCast(oRegAccSec.GetGroup(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+        Catch ex As Exception
+            sb.AppendLine("GetGroup" & vbNewLine & ex.ToString)
+            GoTo Bailout
+        End Try
         If ntGroup Is Nothing Then
             sb.AppendLine("Group konnte nicht ermittelt werden.")
         End If
@@ -57,8 +69,15 @@ Public Class RegManager
         sb.AppendLine(String.Format("AreAccessRulesCanonical: {0}", oRegAccSec.AreAccessRulesCanonical))
         sb.AppendLine(String.Format("AreAccessRulesProtected: {0}", oRegAccSec.AreAccessRulesProtected))
         ' Includes explicit and inherited rules, with identities translated to account names
-        ' so they can be cast to NTAccount below.
-        Dim oAcl = oRegAccSec.GetAccessRules(True, True, GetType(NTAccount))
+        ' so they can be cast to NTAccount below. A SID that names no account makes the translation
+        ' throw, which is reported in the text like the other failures.
+        Dim oAcl As AuthorizationRuleCollection
+        Try
+            oAcl = oRegAccSec.GetAccessRules(True, True, GetType(NTAccount))
+        Catch ex As Exception
+            sb.AppendLine("GetAccessRules" & vbNewLine & ex.ToString)
+            GoTo Bailout
+        End Try
         For Each oRule As System.Security.AccessControl.RegistryAccessRule In oAcl
             Dim nt As NTAccount = DirectCast(oRule.IdentityReference, NTAccount)
             sb.AppendLine(String.Format("Rule: NTAccount({0}) SID({1})", nt.Value, nt.Translate(GetType(SecurityIdentifier))))
@@ -234,7 +253,8 @@ Bailout:
         Dim oReference As IdentityReference
         Me.m_Err.Clear()
         ' If the owner is already the installer service and that is what is requested, nothing
-        ' is changed. Every other case goes on to set the owner.
+        ' is changed. Every other case goes on to set the owner, so an error from reading the
+        ' owner is cleared and only the steps below decide the outcome.
         If Me.IsOwnerTrustedInstaller() Then
             If Me.Err.Occurred Then
                 GoTo Bailout
@@ -243,6 +263,7 @@ Bailout:
                 GoTo Bailout
             End If
         End If
+        Me.m_Err.Clear()
         ' Both privileges are enabled on this process before the key is opened, because the
         ' TakeOwnership open below and the owner change are checked against them.
         Try
@@ -310,6 +331,7 @@ Bailout:
             oRegKey = Registry.LocalMachine.OpenSubKey(Me.m_sRegKey, RegistryKeyPermissionCheck.ReadWriteSubTree, RegistryRights.ChangePermissions)
         Catch ex As Exception
             Me.m_Err.Add(ex, ResRegManager.MsgErrorWhileOpenRegKey, Me.m_sRegKey)
+            GoTo Bailout
         End Try
         If oRegKey Is Nothing Then
             Me.m_Err.Add(ResRegManager.MsgCantFindRegKey, Me.m_sRegKey)

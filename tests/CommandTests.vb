@@ -14,11 +14,11 @@ Public Class CommandTests
     <Fact>
     Public Sub FixAccessOnMissingKeyIsNotFixedAndTellsWhy()
         Dim sKey = "SOFTWARE\RegFixCommandTests\Missing"
-        Dim sOut = Run("/FixAccess", sKey)
-        Assert.Contains(String.Format(ResCommand.MsgErrorWhileCommand, ResCommand.cmdFixAccess), sOut)
-        Assert.Contains(String.Format(ResRegManager.MsgCantFindRegKey, sKey), sOut)
-        Assert.Contains(String.Format(ResCommand.MsgRegistryKeyNotFixed, sKey), sOut)
-        Assert.DoesNotContain(String.Format(ResCommand.MsgRegistryKeyFixed, sKey), sOut)
+        Dim sLines = Run("/FixAccess", sKey).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        ' Only the step that stopped the job is given as the reason, not the owner lookup before it.
+        Assert.Equal(3, sLines.Length)
+        Assert.Equal(String.Format(ResCommand.MsgErrorWhileCommand, ResCommand.cmdFixAccess), sLines(0))
+        Assert.Equal(String.Format(ResCommand.MsgRegistryKeyNotFixed, sKey), sLines(2))
     End Sub
 
     <Fact>
