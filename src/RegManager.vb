@@ -45,7 +45,7 @@ Public Class RegManager
         oRegAccSec = oRegKey.GetAccessControl(AccessControlSections.Access Or AccessControlSections.Owner Or AccessControlSections.Group)
         Dim ntOwner As NTAccount
         Try
-            ntOwner = DirectCast(oRegAccSec.GetOwner(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+            ntOwner = DirectCast(oRegAccSec.GetOwner(GetType(NTAccount)), NTAccount)
         Catch ex As Exception
             sb.AppendLine("GetOwner" & vbNewLine & ex.ToString)
             GoTo Bailout
@@ -56,7 +56,7 @@ Public Class RegManager
         sb.AppendLine(String.Format("Owner: NTAccount({0}) SID({1})", ntOwner.Value, ntOwner.Translate(GetType(SecurityIdentifier))))
         Dim ntGroup As NTAccount
         Try
-            ntGroup = DirectCast(oRegAccSec.GetGroup(GetType(System.Security.Principal.NTAccount)), System.Security.Principal.NTAccount)
+            ntGroup = DirectCast(oRegAccSec.GetGroup(GetType(NTAccount)), NTAccount)
         Catch ex As Exception
             sb.AppendLine("GetGroup" & vbNewLine & ex.ToString)
             GoTo Bailout
@@ -78,10 +78,10 @@ Public Class RegManager
             sb.AppendLine("GetAccessRules" & vbNewLine & ex.ToString)
             GoTo Bailout
         End Try
-        For Each oRule As System.Security.AccessControl.RegistryAccessRule In oAcl
+        For Each oRule As RegistryAccessRule In oAcl
             Dim nt As NTAccount = DirectCast(oRule.IdentityReference, NTAccount)
             sb.AppendLine(String.Format("Rule: NTAccount({0}) SID({1})", nt.Value, nt.Translate(GetType(SecurityIdentifier))))
-            sb.AppendLine(String.Format("" & vbTab & "{0}" & vbTab & "{1}:" & vbTab & "{2}", IIf(oRule.IsInherited, "Inherited", "Explicit"), oRule.AccessControlType, ConvertRegistryRightToText(oRule.RegistryRights)))
+            sb.AppendLine(String.Format(vbTab & "{0}" & vbTab & "{1}:" & vbTab & "{2}", IIf(oRule.IsInherited, "Inherited", "Explicit"), oRule.AccessControlType, ConvertRegistryRightToText(oRule.RegistryRights)))
         Next
 ' Every exit path jumps to this label, so the key is closed exactly once whether or not the steps
 ' above succeeded.
@@ -105,7 +105,7 @@ Bailout:
             Me.m_Err.Add(ResRegManager.MsgCantFindRegKey, Me.m_sRegKey)
             GoTo Bailout
         End If
-        Dim oCurrentUser As System.Security.Principal.SecurityIdentifier = WindowsIdentity.GetCurrent.User
+        Dim oCurrentUser As SecurityIdentifier = WindowsIdentity.GetCurrent.User
         Dim oSec As RegistrySecurity = oRegKey.GetAccessControl(AccessControlSections.Access)
         ' ContainerInherit with PropagationFlags.None applies the rule to this key and lets
         ' subkeys inherit it.
