@@ -304,10 +304,10 @@ Bailout:
         If TrustedInstaller Then
             oReference = New NTAccount("NT SERVICE", "TrustedInstaller")
         Else
-            ' S-1-5-32-544 is the well-known SID of the built-in Administrators group; using
-            ' the SID instead of a name also works on Windows versions with localized group
-            ' names.
-            oReference = New SecurityIdentifier("S-1-5-32-544")
+            ' ConstSIDAdministratorGroup is S-1-5-32-544, the well-known SID of the built-in
+            ' Administrators group; using the SID instead of a name also works on Windows
+            ' versions with localized group names.
+            oReference = New SecurityIdentifier(ResRegManager.ConstSIDAdministratorGroup)
         End If
         ' This only changes the in-memory object; nothing reaches the registry until
         ' SetAccessControl below.
